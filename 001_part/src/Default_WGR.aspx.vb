@@ -122,7 +122,7 @@ Partial Class Default_WGR
 
     End Structure
 
-    Protected Sub GridView1_RowCreated(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewRowEventArgs) Handles GridView1.RowCreated
+    Protected Sub GridView1_RowCreated(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewRowEventArgs) Handles GridView1.RowDataBound
 
         Dim precision As Integer
         Dim TimeStampDiff As DateTime
@@ -131,7 +131,7 @@ Partial Class Default_WGR
         Dim myBatt As Integer
         Dim DeltaTimeSec As Integer
 
-        'Called when a row is about to be created in the gridview. 
+        'Called when a row of the gridview has been bound to its data. 
         If e.Row.RowType = DataControlRowType.DataRow Then
             ' Rows without an Errors value get no status colour and no reading formatting.
             If DataBinder.Eval(e.Row.DataItem, "Errors") Is Nothing Then
@@ -185,7 +185,7 @@ Partial Class Default_WGR
             ' Only the first matching status applies, in this order: no data, inactive, error,
             ' below LCL, above UCL, low battery. The label is replaced only while it still reads
             ' "OK", but the row colour is set either way.
-            If e.Row.Cells.Item(2).Text = "" Then
+            If e.Row.Cells.Item(2).Text = "&nbsp;" Then
                 myLabel = CType(e.Row.FindControl("lblError"), Label)
                 If myLabel IsNot Nothing Then
                     If myLabel.Text = "OK" Then
@@ -449,7 +449,7 @@ Partial Class Default_WGR
     Protected Sub Export_Button_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Export_Button.Click
         globalObject.Log("Enter Export_Button_Click()", "WGRWebApp", ModuleName)
         Try
-            ' Paging is turned off and the grid rebound so the export holds every row; RowCreated
+            ' Paging is turned off and the grid rebound so the export holds every row; RowDataBound
             ' runs again, so the status labels and row colours are exported too.
             GridView1.AllowPaging = False
             GridView1.DataBind()
