@@ -104,11 +104,11 @@ Partial Public Class SMSConfig
         If User.Identity.IsAuthenticated Then
             If User.Identity.Name = "admin" Or User.Identity.Name = "master" Then
             Else
-                Response.Redirect("login.aspx?ReturnUrl=%2fSitesettings.aspx")
+                Response.Redirect("login.aspx?ReturnUrl=%2fSMSConfig.aspx")
             End If
 
         Else
-            Response.Redirect("login.aspx?ReturnUrl=%2fSitesettings.aspx")
+            Response.Redirect("login.aspx?ReturnUrl=%2fSMSConfig.aspx")
         End If
 
 
