@@ -36,7 +36,7 @@ mkdir -p "$SITE/App_Data/Logs" "$RUN/eventlog"
 rm -rf "$RUN/registry" && cp -r "$ROOT/001_part/src/App_Data/registry" "$RUN/registry"
 
 # The SQL Server stand-in keeps WGRData in a SQLite file, made from the schema script when missing.
-mono "$ROOT/stubs/SqlServer/bin/SqlServerStandIn.exe" $DB_PORT "$RUN/WGRData.db" \
+mono "$ROOT/stubs/SqlServer/bin/Debug/net48/SqlServerStandIn.exe" $DB_PORT "$RUN/WGRData.db" \
     "$ROOT/001_part/src/App_Data/WGRData.sql" > "$RUN/sqlserver.log" 2>&1 &
 echo $! > "$RUN/sqlserver.pid"
 wait_for "grep -q listening '$RUN/sqlserver.log'" "the SQL Server stand-in"
