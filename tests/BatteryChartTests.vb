@@ -69,6 +69,14 @@ Public Class BatteryChartTests
         Assert.Empty(Series(b))
         Assert.DoesNotContain("class=""legend""", b.Html)
     End Sub
+
+    <Fact>
+    Public Sub AFailureShowsTheErrorMessage()
+        AppFixture.Sql("UPDATE Nodesettings SET UCL = NULL WHERE NodeID = 40")
+        Dim b As New Browser()
+        b.Get("Graph_UPS_BatteryStatus.aspx")
+        Assert.Equal("Unable to load the data. Please try again.", b.Text("ErrorDisplay_Label"))
+    End Sub
 End Class
 
 Public Class NodeListTests
