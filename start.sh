@@ -9,7 +9,7 @@ PORT="${PORT:-8090}"
 DB_PORT=14330
 
 stop() {
-    [ -f "$RUN/apache.conf" ] && apache2 -f "$RUN/apache.conf" -k stop 2>/dev/null || true
+    [ -f "$RUN/apache.conf" ] && apache2 -f "$RUN/apache.conf" -k stop > /dev/null 2>&1 || true
     for p in "$RUN"/*.pid; do
         [ -f "$p" ] && kill "$(cat "$p")" 2>/dev/null || true
     done
