@@ -56,7 +56,7 @@ Namespace WGRDataCollectionSvc
             Dim Nodes As New List(Of NodeInfo)
             Using cn As New SqlConnection(ConnectionString)
                 cn.Open()
-                Dim cmd As New SqlCommand("SELECT NodeID, [Precision], NodeDetail, MaxValue, MinValue, NodeConfigDetail FROM Nodesettings", cn)
+                Dim cmd As New SqlCommand("SELECT NodeID, [Precision], NodeDetail, MaxValue, MinValue, NodeConfigDetail FROM Nodesettings ORDER BY NodeID", cn)
                 Using dr As SqlDataReader = cmd.ExecuteReader()
                     While dr.Read()
                         Dim Node As New NodeInfo
@@ -74,17 +74,7 @@ Namespace WGRDataCollectionSvc
         End Function
 
         Public Function GetNodeIDListFromDB() As List(Of Integer)
-            Dim NodeIDs As New List(Of Integer)
-            Using cn As New SqlConnection(ConnectionString)
-                cn.Open()
-                Dim cmd As New SqlCommand("SELECT NodeID FROM Nodesettings ORDER BY NodeID", cn)
-                Using dr As SqlDataReader = cmd.ExecuteReader()
-                    While dr.Read()
-                        NodeIDs.Add(dr(0))
-                    End While
-                End Using
-            End Using
-            Return NodeIDs
+            Return New List(Of Integer)(Array.ConvertAll(GetNodeInfoListFromDB(), Function(Node) Node.NodeID))
         End Function
 
         ''' <summary>
