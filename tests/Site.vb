@@ -136,9 +136,14 @@ Public Class Browser
         Return If(m.Success, WebUtility.HtmlDecode(m.Groups(1).Value), Nothing)
     End Function
 
+    ''' <summary>The input tag whose id ends with the given id, or "" where there is none.</summary>
+    Public Function Input(ByVal id As String) As String
+        Return Regex.Match(Html, "<input\b[^>]*id=""[^""]*" & id & """[^>]*>").Value
+    End Function
+
     ''' <summary>The value attribute of the input whose id ends with the given id.</summary>
     Public Function Value(ByVal id As String) As String
-        Dim m As Match = Regex.Match(Html, "<input\b[^>]*id=""[^""]*" & id & """[^>]*>")
-        Return If(m.Success, If(Attr(m.Value, "value"), ""), Nothing)
+        Dim tag As String = Input(id)
+        Return If(tag = "", Nothing, If(Attr(tag, "value"), ""))
     End Function
 End Class

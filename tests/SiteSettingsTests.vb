@@ -42,7 +42,7 @@ Public Class SiteSettingsTests
         Assert.Equal("Plant A", b.Value("SiteName_TextBox"))
         Assert.Equal("mail.local", b.Value("SMTPServer_TextBox"))
         Assert.Equal("Site ID - 1001", b.Text("SiteID_Label"))
-        Assert.Contains("checked=""checked""", Regex.Match(b.Html, "<input[^>]*id=""chLocalSMTPServer""[^>]*>").Value)
+        Assert.Contains("checked=""checked""", b.Input("chLocalSMTPServer"))
     End Sub
 
     <Fact>
@@ -56,7 +56,7 @@ Public Class SiteSettingsTests
 
         b.Post(New Dictionary(Of String, String) From {{"__EVENTTARGET", "chLocalSMTPServer"}, {"chLocalSMTPServer", Nothing}})
         Assert.Equal("", b.Value("SMTPServer_TextBox"))
-        Assert.Contains("disabled", Regex.Match(b.Html, "<input[^>]*id=""SMTPServer_TextBox""[^>]*>").Value)
+        Assert.Contains("disabled", b.Input("SMTPServer_TextBox"))
         b.Click("Update_Button")
         Assert.Equal("", AppFixture.Scalar("SELECT SMTPserver FROM SiteSettings"))
     End Sub

@@ -76,14 +76,14 @@ Public Class WgrStatusTests
         Reading(1, 5)
         Dim b As New Browser()
         b.Get("Default_WGR.aspx")
-        Dim button As String = Regex.Match(b.Html, "<input[^>]*id=""Button1""[^>]*>").Value
+        Dim button As String = b.Input("Button1")
         Assert.Equal("Alarm Status", Browser.Attr(button, "value"))
         Assert.Contains("background-color:Lime", button)
         Assert.Null(Browser.Attr(button, "title"))
 
         AppFixture.Sql("UPDATE LastReadings SET Reading = 11, BatteryStatus = 20")
         b.Get("Default_WGR.aspx")
-        button = Regex.Match(b.Html, "<input[^>]*id=""Button1""[^>]*>").Value
+        button = b.Input("Button1")
         Assert.Contains("background-color:Red", button)
         Assert.Equal("Lower Battery", Browser.Attr(button, "title"))
     End Sub
