@@ -72,8 +72,8 @@ Public Class WgrStatusTests
 
     <Fact>
     Public Sub AlarmStatusFollowsExcursionsAndLowBattery()
-        Node(1, ucl:=10, lcl:=0)
-        Reading(1, 5)
+        Node(1, ucl:=10, lcl:=0) : Reading(1, 5)
+        Node(2, ucl:=10, lcl:=0) : Reading(2, 5)
         Dim b As New Browser()
         b.Get("Default_WGR.aspx")
         Dim button As String = b.Input("Button1")
@@ -81,11 +81,18 @@ Public Class WgrStatusTests
         Assert.Contains("background-color:Lime", button)
         Assert.Null(Browser.Attr(button, "title"))
 
-        AppFixture.Sql("UPDATE LastReadings SET Reading = 11, BatteryStatus = 20")
+        ' A low battery on a node other than the first, with every reading inside its limits.
+        AppFixture.Sql("UPDATE LastReadings SET BatteryStatus = 20 WHERE NodeID = 2")
         b.Get("Default_WGR.aspx")
         button = b.Input("Button1")
         Assert.Contains("background-color:Red", button)
         Assert.Equal("Lower Battery", Browser.Attr(button, "title"))
+
+        AppFixture.Sql("UPDATE LastReadings SET Reading = 11, BatteryStatus = 90 WHERE NodeID = 2")
+        b.Get("Default_WGR.aspx")
+        button = b.Input("Button1")
+        Assert.Contains("background-color:Red", button)
+        Assert.Null(Browser.Attr(button, "title"))
     End Sub
 
     <Fact>

@@ -72,11 +72,12 @@ Partial Class Default_WGR
         Try
             Using sqlConnection As New SqlConnection(connection)
                 sqlConnection.Open()
-                SQL = "SELECT   CASE WHEN (dbo.LastReadings.BatteryStatus <=" & BatteryVoltageTripLimit & ") THEN 'TRUE' ELSE '' END AS BatteryExcursion from LastReadings where dbo.LastReadings.NodeID in (Select NodeID from Nodesettings where DeviceDetail='WGR') "
+                SQL = "SELECT   CASE WHEN (dbo.LastReadings.BatteryStatus <=" & BatteryVoltageTripLimit & ") THEN 'TRUE' ELSE '' END AS BatteryExcursion from LastReadings where dbo.LastReadings.NodeID in (Select NodeID from Nodesettings where DeviceDetail='WGR') order by BatteryExcursion desc"
 
                 Dim SqlCommand1 As New SqlCommand(SQL, sqlConnection)       'Performing SqlCommand on the sqlConnection.
-                ' ExecuteScalar reads only the first column of the first row. No rows gives
-                ' Nothing, which does not equal "TRUE".
+                ' ExecuteScalar reads only the first column of the first row; 'TRUE' rows sort
+                ' first, so any node's low battery is found. No rows gives Nothing, which does not
+                ' equal "TRUE".
                 If SqlCommand1.ExecuteScalar() = "TRUE" Then    'If it finds any excursions that will be returned as True else Null
 
                     globalObject.Log("BatteryExcursionDetect = TRUE", "WGRWebApp", ModuleName)
@@ -91,8 +92,8 @@ Partial Class Default_WGR
                     Button1.Text = "Alarm Status"
 
                 End If
-                ' This runs after the battery check and sets BackColor again, so the final colour
-                ' follows ExcursionDetect alone, while a "Lower Battery" tooltip set above stays.
+                ' This runs after the battery check: an excursion makes the button red, and
+                ' otherwise a red set above for a low battery stays.
                 SQL = "SELECT * FROM ExcursionDetect"
                 Dim SqlCommand2 As New SqlCommand(SQL, sqlConnection)       'Performing SqlCommand on the sqlConnection.
                 If SqlCommand2.ExecuteScalar() = "TRUE" Then
@@ -101,7 +102,9 @@ Partial Class Default_WGR
                     Button1.Text = "Alarm Status"
                 Else
 
-                    Button1.BackColor = System.Drawing.Color.Lime
+                    If Button1.BackColor <> System.Drawing.Color.Red Then
+                        Button1.BackColor = System.Drawing.Color.Lime
+                    End If
                     Button1.Text = "Alarm Status"
                 End If
 
@@ -413,25 +416,28 @@ Partial Class Default_WGR
             Next
 
 
-            conn.Open()
+            ' Using closes the connection and its reader when the query fails too.
+            Using conn
+                conn.Open()
 
-            Dim com As New SqlCommand(TotalStrSQL.ToString(), conn)
-            com.Parameters.AddWithValue("@date1", date1)
-            com.Parameters.AddWithValue("@date2", date2)
-            Dim dr As SqlDataReader
-            'here we are creating the sqlreader object and passing in the data from the command.
-            dr = com.ExecuteReader()
-            Dim index As Integer = 0
-            While dr.Read()
-                ' 1 means the node had one distinct non-zero reading in the window, and 2 means it
-                ' had more than one.
-                If ServerNodeDetails.ContainsKey(dr(1)) = True Then
-                    ServerNodeDetails(dr(1)) = 2
-                Else
-                    ServerNodeDetails.Add(dr(1), 1)
-                End If
-            End While
-            conn.Close()
+                Dim com As New SqlCommand(TotalStrSQL.ToString(), conn)
+                com.Parameters.AddWithValue("@date1", date1)
+                com.Parameters.AddWithValue("@date2", date2)
+                Dim dr As SqlDataReader
+                'here we are creating the sqlreader object and passing in the data from the command.
+                dr = com.ExecuteReader()
+                Dim index As Integer = 0
+                While dr.Read()
+                    ' 1 means the node had one distinct non-zero reading in the window, and 2 means it
+                    ' had more than one.
+                    If ServerNodeDetails.ContainsKey(dr(1)) = True Then
+                        ServerNodeDetails(dr(1)) = 2
+                    Else
+                        ServerNodeDetails.Add(dr(1), 1)
+                    End If
+                End While
+                conn.Close()
+            End Using
 
 
         Catch ex As Exception

@@ -112,6 +112,9 @@ Partial Public Class SMSConfig
         End If
 
 
+        ' Load runs before the button handlers, so a message set by a handler in the same postback
+        ' is not wiped, and this runs before GetSiteDetail, so its failure message stays.
+        ErrorDisplay_Label.Text = ""
         If Not IsPostBack Then
             GetSiteDetail()
 
@@ -148,9 +151,6 @@ Partial Public Class SMSConfig
             End If
 
         End If
-        ' Load runs before the button handlers, so a message set by a handler in the same postback
-        ' is not wiped.
-        ErrorDisplay_Label.Text = ""
     End Sub
 
 
