@@ -71,6 +71,18 @@ Public Class BatteryChartTests
     End Sub
 
     <Fact>
+    Public Sub ANullReadingDropsOnlyThatBatterysSeries()
+        AppFixture.Sql("UPDATE WTRUPSLastReadings SET Reading1 = NULL, Reading2 = NULL, Reading3 = NULL WHERE NodeID = 40")
+        Dim b As New Browser()
+        b.Get("Graph_UPS_BatteryStatus.aspx")
+        b.Click("Add_Button", "Temperature_CheckBox", "on", "Resistance_CheckBox", "on")
+        Dim rows As String() = Series(b)
+        Assert.Equal(3, rows.Length)
+        Assert.All(rows, Sub(r) Assert.Contains("43-UPS1_Bank1_Battery2", r))
+        Assert.Equal("", b.Text("ErrorDisplay_Label"))
+    End Sub
+
+    <Fact>
     Public Sub AFailureShowsTheErrorMessage()
         AppFixture.Sql("UPDATE Nodesettings SET UCL = NULL WHERE NodeID = 40")
         Dim b As New Browser()

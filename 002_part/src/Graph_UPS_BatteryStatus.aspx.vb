@@ -160,6 +160,7 @@ Partial Public Class Graph_UPS_BatteryStatus
             SelectedNodeID_TextBox.Text = dt1
         Catch ex As Exception
             globalObject.Log(ex.Message, "WGRWebApp", ModuleName)
+            SelectedNodeID_TextBox.Text = ""
         End Try
     End Sub
 
@@ -198,8 +199,8 @@ Partial Public Class Graph_UPS_BatteryStatus
         Next
 
         ' Drops the trailing comma. When nothing was appended the builder is empty, Remove(-1, 1)
-        ' throws ArgumentOutOfRangeException, and FillNodeList logs it and leaves
-        ' SelectedNodeID_TextBox unchanged.
+        ' throws ArgumentOutOfRangeException, and FillNodeList logs it and empties
+        ' SelectedNodeID_TextBox.
         ChildNode = build.ToString().Remove(build.ToString().Length - 1, 1)
         ' Choosing "ALL" as the UPS ignores the bank and battery list built above.
         If UPS_DropDownList.SelectedValue = "ALL" Then
@@ -290,8 +291,9 @@ Partial Public Class Graph_UPS_BatteryStatus
                     If Not dr.HasRows Then
                         dr.Close()
                         sqlCommand = Nothing
+                        Chart1.Series.EndUpdate()
                         ' Returning here ends the method, so a node with no row stops every later
-                        ' node, the axis breaks and EndUpdate for this measurement.
+                        ' node and the axis breaks for this measurement; Finally closes scn.
                         Return
                     End If
                     OverallData = 0
@@ -307,13 +309,16 @@ Partial Public Class Graph_UPS_BatteryStatus
                         If dr(0) Is System.DBNull.Value Then
                             ' Continue For leaves the While loop and moves on to the next node, so
                             ' a null reading or timestamp drops that node's whole series,
-                            ' including its colour and tooltip.
+                            ' including its colour and tooltip. The reader is closed first, as the
+                            ' next node's query needs the connection.
+                            dr.Close()
                             Continue For
                         Else
                             OverallData = dr(0)
                         End If
 
                         If dr(1) Is System.DBNull.Value Then
+                            dr.Close()
                             Continue For
                         Else
                             dtime = dr(1)
@@ -360,6 +365,10 @@ Partial Public Class Graph_UPS_BatteryStatus
             Catch Ex As Exception
                 globalObject.Log(Ex.Message, "WGRWebApp", ModuleName)
                 ErrorDisplay_Label.Text = globalObject.Error_Message
+            Finally
+                If scn IsNot Nothing Then
+                    scn.Close()
+                End If
             End Try
 
         End If
@@ -418,6 +427,7 @@ Partial Public Class Graph_UPS_BatteryStatus
                     If Not dr.HasRows Then
                         dr.Close()
                         sqlCommand = Nothing
+                        Chart1.Series.EndUpdate()
                         Return
                     End If
                     OverallData = 0
@@ -428,12 +438,14 @@ Partial Public Class Graph_UPS_BatteryStatus
                         Dim iTemp_X As Integer = intNodeCtr ' Temp_X
 
                         If dr(0) Is System.DBNull.Value Then
+                            dr.Close()
                             Continue For
                         Else
                             OverallData = dr(0)
                         End If
 
                         If dr(1) Is System.DBNull.Value Then
+                            dr.Close()
                             Continue For
                         Else
                             dtime = dr(1)
@@ -479,6 +491,10 @@ Partial Public Class Graph_UPS_BatteryStatus
             Catch Ex As Exception
                 globalObject.Log(Ex.Message, "WGRWebApp", ModuleName)
                 ErrorDisplay_Label.Text = globalObject.Error_Message
+            Finally
+                If scn IsNot Nothing Then
+                    scn.Close()
+                End If
             End Try
 
         End If
@@ -531,6 +547,7 @@ Partial Public Class Graph_UPS_BatteryStatus
                     If Not dr.HasRows Then
                         dr.Close()
                         sqlCommand = Nothing
+                        Chart1.Series.EndUpdate()
                         Return
                     End If
                     OverallData = 0
@@ -541,12 +558,14 @@ Partial Public Class Graph_UPS_BatteryStatus
 
                         Dim iTemp_X As Integer = intNodeCtr ' Temp_X
                         If dr(0) Is System.DBNull.Value Then
+                            dr.Close()
                             Continue For
                         Else
                             OverallData = dr(0)
                         End If
 
                         If dr(1) Is System.DBNull.Value Then
+                            dr.Close()
                             Continue For
                         Else
                             dtime = dr(1)
@@ -589,6 +608,10 @@ Partial Public Class Graph_UPS_BatteryStatus
             Catch Ex As Exception
                 globalObject.Log(Ex.Message, "WGRWebApp", ModuleName)
                 ErrorDisplay_Label.Text = globalObject.Error_Message
+            Finally
+                If scn IsNot Nothing Then
+                    scn.Close()
+                End If
             End Try
 
         End If
