@@ -29,15 +29,15 @@ mkdir -p "$RUN"
 stop
 [ "${1:-}" = "stop" ] && exit 0
 
-dotnet build "$ROOT/002_part/src/App.vbproj" -nologo -v q
+dotnet build "$ROOT/Security.Graph/App.vbproj" -nologo -v q
 dotnet build "$ROOT/stubs/SqlServer/SqlServer.vbproj" -nologo -v q
-cp "$ROOT"/001_part/src/*.aspx "$ROOT"/002_part/src/*.aspx "$ROOT/001_part/src/Web.config" "$SITE/"
+cp "$ROOT"/Security/*.aspx "$ROOT"/Security.Graph/*.aspx "$ROOT/Security/Web.config" "$SITE/"
 mkdir -p "$SITE/App_Data/Logs" "$RUN/eventlog"
-rm -rf "$RUN/registry" && cp -r "$ROOT/001_part/src/App_Data/registry" "$RUN/registry"
+rm -rf "$RUN/registry" && cp -r "$ROOT/Security/App_Data/registry" "$RUN/registry"
 
 # The SQL Server stand-in keeps WGRData in a SQLite file, made from the schema script when missing.
 mono "$ROOT/stubs/SqlServer/bin/Debug/net48/SqlServerStandIn.exe" $DB_PORT "$RUN/WGRData.db" \
-    "$ROOT/001_part/src/App_Data/WGRData.sql" > "$RUN/sqlserver.log" 2>&1 &
+    "$ROOT/Security/App_Data/WGRData.sql" > "$RUN/sqlserver.log" 2>&1 &
 echo $! > "$RUN/sqlserver.pid"
 wait_for "grep -q listening '$RUN/sqlserver.log'" "the SQL Server stand-in"
 
