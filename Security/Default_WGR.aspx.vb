@@ -32,10 +32,6 @@ Partial Class Default_WGR
 
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
-        Dim conStr As String = ConfigurationManager.ConnectionStrings("WGRDataConnectionString").ConnectionString
-        Dim strSQL As String = ""
-        Dim Idx As Integer = 0
-
         globalObject.Log("Enter Page_Load()", "WGRWebApp", ModuleName)
         Try
             ' NodeList must be loaded before binding, because GetNodeIDDelta and IsVerifyEnabled
@@ -46,7 +42,6 @@ Partial Class Default_WGR
             ' then logs it, and GetDuplicateData and UpdateAlarmStatus do not run.
             Dim cypressKey As RegistryKey = _
              Registry.LocalMachine.OpenSubKey("Software\Cypress", False)
-            NodeList = globalObject.GetNodeInfoListFromDB()
             ' A missing or empty registry value keeps the field default: 4 for the interval count
             ' and 0 for the trip limit.
             If cypressKey.GetValue("NodeSampleIntervalCount") <> "" Then
@@ -125,7 +120,7 @@ Partial Class Default_WGR
 
     End Structure
 
-    Protected Sub GridView1_RowCreated(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewRowEventArgs) Handles GridView1.RowDataBound
+    Protected Sub GridView1_RowDataBound(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewRowEventArgs) Handles GridView1.RowDataBound
 
         Dim precision As Integer
         Dim TimeStampDiff As DateTime
@@ -178,10 +173,10 @@ Partial Class Default_WGR
             End If
 
             Dim ErrorVal As String = ("")
-            Dim Alpha As String = (DataBinder.Eval(e.Row.DataItem, "Error_val")).ToString()
+            Dim ErrorValText As String = (DataBinder.Eval(e.Row.DataItem, "Error_val")).ToString()
 
 
-            If Not Alpha = ("") Then
+            If Not ErrorValText = ("") Then
                 ErrorVal = DataBinder.Eval(e.Row.DataItem, "Error_val")
             End If
 
@@ -426,7 +421,6 @@ Partial Class Default_WGR
                 Dim dr As SqlDataReader
                 'here we are creating the sqlreader object and passing in the data from the command.
                 dr = com.ExecuteReader()
-                Dim index As Integer = 0
                 While dr.Read()
                     ' 1 means the node had one distinct non-zero reading in the window, and 2 means it
                     ' had more than one.
