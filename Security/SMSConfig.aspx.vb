@@ -19,7 +19,7 @@ Partial Public Class SMSConfig
 
         Dim RecipientName As String = ""
         Dim PhoneNumber As String = ""
-        Dim GridViewExisting As Boolean = False
+        Dim PhoneNumberExisting As Boolean = False
 
         ' An empty phone number is ignored without any message.
         If AddTextBox.Text = "" Then
@@ -41,7 +41,7 @@ Partial Public Class SMSConfig
                 'Fetch phone # from the grid
                 Dim cmd As SqlCommand = New SqlCommand(SqlSelectStatement, cn)
                 Dim drSL As SqlDataReader = cmd.ExecuteReader()
-                GridViewExisting = False
+                PhoneNumberExisting = False
 
                 While drSL.Read()
                     If drSL.Item(0) Is DBNull.Value Then
@@ -52,14 +52,14 @@ Partial Public Class SMSConfig
                     ' Exact text match only; numbers that differ in spacing or format count as
                     ' distinct.
                     If PhoneNumber = AddTextBox.Text Then
-                        GridViewExisting = True
+                        PhoneNumberExisting = True
                         Exit While
                     End If
                 End While
                 cn.Close()
                 ' A duplicate returns with no message shown, and the exit log line below is
                 ' skipped.
-                If GridViewExisting = True Then
+                If PhoneNumberExisting = True Then
                     Return
                 End If
             End Using
@@ -76,7 +76,7 @@ Partial Public Class SMSConfig
                 cmd1.Parameters.AddWithValue("@Phonenum", AddTextBox.Text)
                 cmd1.Parameters.AddWithValue("@Description", RecipientName)
                 cmd1.Parameters.AddWithValue("@Email", Email_TextBox.Text)
-                Dim obj As Object = cmd1.ExecuteScalar()
+                cmd1.ExecuteScalar()
                 cn1.Close()
 
             End Using
@@ -88,8 +88,7 @@ Partial Public Class SMSConfig
 
         Catch ex As Exception
             ' Only the exception message is recorded; the user sees a generic prompt.
-            Dim objGlobal As New CGlobal
-            objGlobal.WriteToEventLog(ex.Message, EventLogEntryType.Error)
+            globalObject.WriteToEventLog(ex.Message, EventLogEntryType.Error)
             ErrorDisplay_Label.Text = "Please Verify the input and try again."
         End Try
 
@@ -202,7 +201,6 @@ Partial Public Class SMSConfig
                 Dim cmd As SqlCommand = New SqlCommand(SqlSelectStatement, cn)
 
                 Dim drSL As SqlDataReader = cmd.ExecuteReader()
-                Dim boolExisting As Boolean = False
 
                 ' Each row overwrites the fields, so with several rows the last one read wins. A
                 ' NULL in any column makes the conversion throw, and the catch leaves the fields
@@ -229,8 +227,7 @@ Partial Public Class SMSConfig
             RegWgr.Close()
 
         Catch ex As Exception
-            Dim objGlobal As New CGlobal
-            objGlobal.WriteToEventLog(ex.Message, EventLogEntryType.Error)
+            globalObject.WriteToEventLog(ex.Message, EventLogEntryType.Error)
             ErrorDisplay_Label.Text = "Please Verify the input and try again."
 
         End Try
@@ -238,7 +235,7 @@ Partial Public Class SMSConfig
     End Sub
 
     Protected Sub Update_Button_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Update_Button.Click
-        Dim SqlInsertStatement As String = ""
+        Dim SqlUpdateStatement As String = ""
 
         Try
             Dim SiteName As String = SiteName_TextBox.Text
@@ -246,19 +243,19 @@ Partial Public Class SMSConfig
             Using cn As New SqlConnection(ConnectionString)
                 cn.Open()
                 'Update site name and SMTP settings
-                SqlInsertStatement = "Update [WGRData].[dbo].[SiteSettings] Set SiteName=@SiteName, " +
+                SqlUpdateStatement = "Update [WGRData].[dbo].[SiteSettings] Set SiteName=@SiteName, " +
                 "SMTPServer=@SMTPServer, SMTPPort=@SMTPPort, " +
                 "SMTPUserID=@SMTPUserID, SMTPUserPwd=@SMTPUserPwd, " +
                 "SMTPDomain=@SMTPDomain"
 
-                Dim cmd1 As SqlCommand = New SqlCommand(SqlInsertStatement, cn)
+                Dim cmd1 As SqlCommand = New SqlCommand(SqlUpdateStatement, cn)
                 cmd1.Parameters.AddWithValue("@SiteName", SiteName)
                 cmd1.Parameters.AddWithValue("@SMTPServer", SMTPServer_TextBox.Text)
                 cmd1.Parameters.AddWithValue("@SMTPPort", SMTPPort_TextBox.Text)
                 cmd1.Parameters.AddWithValue("@SMTPUserID", UserID_TextBox.Text)
                 cmd1.Parameters.AddWithValue("@SMTPUserPwd", Password_TextBox.Text)
                 cmd1.Parameters.AddWithValue("@SMTPDomain", Domain_TextBox.Text)
-                Dim obj As Object = cmd1.ExecuteScalar()
+                cmd1.ExecuteScalar()
                 cn.Close()
 
             End Using
@@ -266,8 +263,7 @@ Partial Public Class SMSConfig
             globalObject.Log("SiteName " & SiteName_TextBox.Text & " added successfully.", "SiteSettings_Trace", "")
 
         Catch ex As Exception
-            Dim objGlobal As New CGlobal
-            objGlobal.WriteToEventLog(ex.Message, EventLogEntryType.Error)
+            globalObject.WriteToEventLog(ex.Message, EventLogEntryType.Error)
             globalObject.Log(ex.Message, "WGRWebApp", ModuleName)
             ErrorDisplay_Label.Text = "Please Verify the input and try again."
 
