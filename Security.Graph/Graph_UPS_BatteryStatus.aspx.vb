@@ -153,11 +153,8 @@ Partial Public Class Graph_UPS_BatteryStatus
 
 #Region "FillNodeList"
     Private Sub FillNodeList()
-        Dim NodeString As String = ""
-        Dim dt1 As String = ""
         Try
-            dt1 = GetSelectedBatteryList()
-            SelectedNodeID_TextBox.Text = dt1
+            SelectedNodeID_TextBox.Text = GetSelectedBatteryList()
         Catch ex As Exception
             globalObject.Log(ex.Message, "WGRWebApp", ModuleName)
             SelectedNodeID_TextBox.Text = ""
@@ -165,34 +162,30 @@ Partial Public Class Graph_UPS_BatteryStatus
     End Sub
 
     Private Function GetSelectedBatteryList() As String
-        Dim retval As Integer
+        Dim BatteryNo As Integer
         Dim BankNo As Integer
         Dim stretval As String
         Dim build As New System.Text.StringBuilder
         Dim ChildNode As String
-        Dim ParentNode As String
-        Dim s As String = "test,test,"
-        Dim RequiredString As String = s.Remove(s.Length - 1, 1)
         Dim Nodelist As String
-        ParentNode = ""
 
         For BankNo = 0 To Bank_DropDownList.Items.Count - 1
-            For retval = 0 To Battery_ListBox.Items.Count - 1
+            For BatteryNo = 0 To Battery_ListBox.Items.Count - 1
                 'If values are null then add ALL  values
                 If Bank_DropDownList.SelectedValue = "ALL" Then
                     ' With bank "ALL", every bank is combined with every battery. Each entry is
                     ' written as 'UPS_Bank_Battery' in single quotes and followed by a comma, so
                     ' two banks and three batteries give six entries.
-                    build.Append("'" & UPS_DropDownList.SelectedValue & "_" & Bank_DropDownList.Items.Item(BankNo).Text & "_" & Battery_ListBox.Items.Item(retval).Text + "'")
+                    build.Append("'" & UPS_DropDownList.SelectedValue & "_" & Bank_DropDownList.Items.Item(BankNo).Text & "_" & Battery_ListBox.Items.Item(BatteryNo).Text + "'")
                     build.Append(",")
                 ElseIf Battery_ListBox.SelectedValue = "ALL" Then
                     ' A battery selection of "ALL" takes every battery of the single selected
                     ' bank.
-                    build.Append("'" & UPS_DropDownList.SelectedValue & "_" & Bank_DropDownList.SelectedValue & "_" & Battery_ListBox.Items.Item(retval).Text + "'")
+                    build.Append("'" & UPS_DropDownList.SelectedValue & "_" & Bank_DropDownList.SelectedValue & "_" & Battery_ListBox.Items.Item(BatteryNo).Text + "'")
                     build.Append(",")
-                ElseIf Battery_ListBox.Items(retval).Selected = True Then
+                ElseIf Battery_ListBox.Items(BatteryNo).Selected = True Then
                     ' Otherwise only the batteries highlighted in the list box are taken.
-                    build.Append("'" & UPS_DropDownList.SelectedValue & "_" & Bank_DropDownList.SelectedValue & "_" & Battery_ListBox.Items.Item(retval).Text + "'")
+                    build.Append("'" & UPS_DropDownList.SelectedValue & "_" & Bank_DropDownList.SelectedValue & "_" & Battery_ListBox.Items.Item(BatteryNo).Text + "'")
                     build.Append(",")
                 End If
             Next
@@ -215,7 +208,7 @@ Partial Public Class Graph_UPS_BatteryStatus
         Else
             ' The first character of the returned list is dropped. An empty string here makes
             ' Remove throw, which FillNodeList catches the same way.
-            stretval = Nodelist.ToString().Remove(0, 1)
+            stretval = Nodelist.Remove(0, 1)
         End If
         Return stretval
     End Function
@@ -245,18 +238,14 @@ Partial Public Class Graph_UPS_BatteryStatus
             Chart1.Series.BeginUpdate()
             Dim intNodeCtr As Integer
             Dim dtLCL As Integer
-            Dim dtData As Dictionary(Of DateTime, Double)
             Dim dtNodeID As Integer
-            Dim strNodeList As List(Of Integer)
+            Dim NodeIDList As List(Of Integer)
             Dim SelectStatement As String = ""
-            Dim NodeToBeAdded As Integer = 0
             ' GetNodeList returns Nothing on a parse error; the Count call inside the Try then
             ' fails and is logged.
-            strNodeList = GetNodeList(SelectedNodeID_TextBox.Text)
-            Dim NodeCtr As Integer = 0
+            NodeIDList = GetNodeList(SelectedNodeID_TextBox.Text)
             intNodeCtr = 0
             dtNodeID = 0
-            dtData = New Dictionary(Of DateTime, Double)
             Dim dr As System.Data.SqlClient.SqlDataReader = Nothing
             Dim scn As System.Data.SqlClient.SqlConnection = Nothing
             dtLCL = 0
@@ -266,20 +255,18 @@ Partial Public Class Graph_UPS_BatteryStatus
                 scn = New SqlConnection(ConnectionString)
                 scn.Open()
 
-                For intNodeCtr = 0 To strNodeList.Count - 1
-                    dtNodeID = strNodeList(intNodeCtr)
-                    Dim bIsDataPresent As Integer = 0
+                For intNodeCtr = 0 To NodeIDList.Count - 1
+                    dtNodeID = NodeIDList(intNodeCtr)
                     ' This lookup throws KeyNotFoundException for a node ID with no entry in
                     ' Device_Description. The Catch below logs it and shows Error_Message, and the
                     ' remaining nodes are not charted.
                     Dim strDESC As String = Device_Description(dtNodeID)
                     Dim s As String = ""
-                    s = CStr(dtNodeID) & "-" & strDESC & "_Voltage"
+                    s = dtNodeID & "-" & strDESC & "_Voltage"
                     If ContainsSeries(s) > -1 Then
                     End If
 
                     Dim ser_WS As New ChartSeries(s, ChartSeriesType.Column)
-                    Dim SelectAttributes As String = ""
                     Dim OverallData As Double
 
                     ' Voltage readings and limits share the same node ID, while the temperature
@@ -297,15 +284,11 @@ Partial Public Class Graph_UPS_BatteryStatus
                         Return
                     End If
                     OverallData = 0
-                    Dim bTemp As Boolean = False
-                    Dim btempcheck As Boolean = False
+                    Dim AboveUCL As Boolean = False
+                    Dim BelowLCL As Boolean = False
                     Dim dtime As String = ""
 
                     While dr.Read()
-                        ' The X value is the node's position in the list, so each node gets one
-                        ' column. The third node in SelectedNodeID_TextBox is drawn at X = 2.
-                        Dim iTemp_X As Integer = intNodeCtr ' Temp_X
-
                         If dr(0) Is System.DBNull.Value Then
                             ' Continue For leaves the While loop and moves on to the next node, so
                             ' a null reading or timestamp drops that node's whole series,
@@ -325,10 +308,10 @@ Partial Public Class Graph_UPS_BatteryStatus
                         End If
                         'Afor LCL
                         If dr(2) <> "" Then
-                            bTemp = Convert.ToBoolean(dr(2))
+                            AboveUCL = Convert.ToBoolean(dr(2))
                         End If
                         If dr(3) <> "" Then
-                            btempcheck = Convert.ToBoolean(dr(3))
+                            BelowLCL = Convert.ToBoolean(dr(3))
                         End If
 
                         ' Limits are held as Integer and overwritten for each node, so only the
@@ -336,7 +319,9 @@ Partial Public Class Graph_UPS_BatteryStatus
                         dtUCL = dr(4)
                         dtLCL = dr(5)
 
-                        ser_WS.Points.Add(CDbl(iTemp_X), OverallData) '                           TEMP_X GOES HERE INSTEAD OF UNIT_ID
+                        ' The X value is the node's position in the list, so each node gets one
+                        ' column. The third node in SelectedNodeID_TextBox is drawn at X = 2.
+                        ser_WS.Points.Add(intNodeCtr, OverallData)
                     End While
                     ser_WS.XAxis = Chart1.PrimaryXAxis
                     ser_WS.YAxis = Chart1.PrimaryYAxis
@@ -344,7 +329,7 @@ Partial Public Class Graph_UPS_BatteryStatus
                     ser_WS.Text = s
                     dr.Close()
                     'If Data Above or Below Threshold,make the series red
-                    If bTemp = CBool("TRUE") Or btempcheck = CBool("TRUE") Then
+                    If AboveUCL = True Or BelowLCL = True Then
                         ser_WS.Style.Interior = New Syncfusion.Drawing.BrushInfo(Syncfusion.Drawing.GradientStyle.ForwardDiagonal, Color.Red, Color.Red)
                     Else
                         ser_WS.Style.Interior = New Syncfusion.Drawing.BrushInfo(Syncfusion.Drawing.GradientStyle.ForwardDiagonal, Color.Green, Color.Green)
@@ -382,16 +367,12 @@ Partial Public Class Graph_UPS_BatteryStatus
             Chart1.Series.BeginUpdate()
             Dim intNodeCtr As Integer
             Dim dtLCL As Integer
-            Dim dtData As Dictionary(Of DateTime, Double)
             Dim dtNodeID As Integer
-            Dim strNodeList As List(Of Integer)
+            Dim NodeIDList As List(Of Integer)
             Dim SelectStatement As String = ""
-            Dim NodeToBeAdded As Integer = 0
-            strNodeList = GetNodeList(SelectedNodeID_TextBox.Text)
-            Dim NodeCtr As Integer = 0
+            NodeIDList = GetNodeList(SelectedNodeID_TextBox.Text)
             intNodeCtr = 0
             dtNodeID = 0
-            dtData = New Dictionary(Of DateTime, Double)
             Dim dr As System.Data.SqlClient.SqlDataReader = Nothing
             Dim scn As System.Data.SqlClient.SqlConnection = Nothing
             dtLCL = 0
@@ -401,12 +382,11 @@ Partial Public Class Graph_UPS_BatteryStatus
                 scn = New SqlConnection(ConnectionString)
                 scn.Open()
 
-                For intNodeCtr = 0 To strNodeList.Count - 1
-                    dtNodeID = strNodeList(intNodeCtr)
-                    Dim bIsDataPresent As Integer = 0
+                For intNodeCtr = 0 To NodeIDList.Count - 1
+                    dtNodeID = NodeIDList(intNodeCtr)
                     Dim strDESC As String = Device_Description(dtNodeID)
                     Dim s As String = ""
-                    s = CStr(dtNodeID) & "-" & strDESC & "_Temperature"
+                    s = dtNodeID & "-" & strDESC & "_Temperature"
                     ' Series names end in "_Temperature", so this only matches a series added
                     ' earlier in this same loop.
                     If ContainsSeries(s) > -1 Then
@@ -414,7 +394,6 @@ Partial Public Class Graph_UPS_BatteryStatus
                     End If
 
                     Dim ser_WS As New ChartSeries(s, ChartSeriesType.Column)
-                    Dim SelectAttributes As String = ""
                     Dim OverallData As Double
 
                     ' Temperature limits come from the Nodesettings row one node ID above the
@@ -431,11 +410,10 @@ Partial Public Class Graph_UPS_BatteryStatus
                         Return
                     End If
                     OverallData = 0
-                    Dim bTemp As Boolean = False
-                    Dim btempcheck As Boolean = False
+                    Dim AboveUCL As Boolean = False
+                    Dim BelowLCL As Boolean = False
                     Dim dtime As String = ""
                     While dr.Read()
-                        Dim iTemp_X As Integer = intNodeCtr ' Temp_X
 
                         If dr(0) Is System.DBNull.Value Then
                             dr.Close()
@@ -452,22 +430,22 @@ Partial Public Class Graph_UPS_BatteryStatus
                         End If
                         'Afor LCL
                         If dr(2) <> "" Then
-                            bTemp = Convert.ToBoolean(dr(2))
+                            AboveUCL = Convert.ToBoolean(dr(2))
                         End If
                         If dr(3) <> "" Then
-                            btempcheck = Convert.ToBoolean(dr(3))
+                            BelowLCL = Convert.ToBoolean(dr(3))
                         End If
 
                         dtUCL = dr(4)
                         dtLCL = dr(5)
 
-                        ser_WS.Points.Add(CDbl(iTemp_X), OverallData) '                           TEMP_X GOES HERE INSTEAD OF UNIT_ID
+                        ser_WS.Points.Add(intNodeCtr, OverallData)
                     End While
                     
                     ser_WS.Text = s
                     dr.Close()
                     'If Data Above or Below Threshold,make the series red
-                    If bTemp = CBool("TRUE") Or btempcheck = CBool("TRUE") Then
+                    If AboveUCL = True Or BelowLCL = True Then
                         ser_WS.Style.Interior = New Syncfusion.Drawing.BrushInfo(Syncfusion.Drawing.GradientStyle.ForwardDiagonal, Color.Red, Color.Red)
                     Else
                         ser_WS.Style.Interior = New Syncfusion.Drawing.BrushInfo(Syncfusion.Drawing.GradientStyle.ForwardDiagonal, Color.Green, Color.Green)
@@ -507,16 +485,12 @@ Partial Public Class Graph_UPS_BatteryStatus
             Chart1.Series.BeginUpdate()
             Dim intNodeCtr As Integer
             Dim dtLCL As Integer
-            Dim dtData As Dictionary(Of DateTime, Double)
             Dim dtNodeID As Integer
-            Dim strNodeList As List(Of Integer)
+            Dim NodeIDList As List(Of Integer)
             Dim SelectStatement As String = ""
-            Dim NodeToBeAdded As Integer = 0
-            strNodeList = GetNodeList(SelectedNodeID_TextBox.Text)
-            Dim NodeCtr As Integer = 0
+            NodeIDList = GetNodeList(SelectedNodeID_TextBox.Text)
             intNodeCtr = 0
             dtNodeID = 0
-            dtData = New Dictionary(Of DateTime, Double)
             Dim dr As System.Data.SqlClient.SqlDataReader = Nothing
             Dim scn As System.Data.SqlClient.SqlConnection = Nothing
             dtLCL = 0
@@ -526,17 +500,15 @@ Partial Public Class Graph_UPS_BatteryStatus
                 scn = New SqlConnection(ConnectionString)
                 scn.Open()
 
-                For intNodeCtr = 0 To strNodeList.Count - 1
-                    dtNodeID = strNodeList(intNodeCtr)
-                    Dim bIsDataPresent As Integer = 0
+                For intNodeCtr = 0 To NodeIDList.Count - 1
+                    dtNodeID = NodeIDList(intNodeCtr)
                     Dim strDESC As String = Device_Description(dtNodeID)
                     Dim s As String = ""
-                    s = CStr(dtNodeID) & "-" & strDESC & "_Resistance"
+                    s = dtNodeID & "-" & strDESC & "_Resistance"
                     If ContainsSeries(s) > -1 Then
                         Continue For
                     End If
                     Dim ser_WS As New ChartSeries(s, ChartSeriesType.Column)
-                    Dim SelectAttributes As String = ""
                     Dim OverallData As Double
                     ' Resistance limits are joined two node IDs above the battery node. For node
                     ' 40, Reading3 comes from row 40 and UCL/LCL from Nodesettings row 42.
@@ -551,12 +523,11 @@ Partial Public Class Graph_UPS_BatteryStatus
                         Return
                     End If
                     OverallData = 0
-                    Dim bTemp As Boolean = False
-                    Dim btempcheck As Boolean = False
+                    Dim AboveUCL As Boolean = False
+                    Dim BelowLCL As Boolean = False
                     Dim dtime As String = ""
                     While dr.Read()
 
-                        Dim iTemp_X As Integer = intNodeCtr ' Temp_X
                         If dr(0) Is System.DBNull.Value Then
                             dr.Close()
                             Continue For
@@ -572,21 +543,21 @@ Partial Public Class Graph_UPS_BatteryStatus
                         End If
                         'Afor LCL
                         If dr(2) <> "" Then
-                            bTemp = Convert.ToBoolean(dr(2))
+                            AboveUCL = Convert.ToBoolean(dr(2))
                         End If
                         If dr(3) <> "" Then
-                            btempcheck = Convert.ToBoolean(dr(3))
+                            BelowLCL = Convert.ToBoolean(dr(3))
                         End If
 
                         dtUCL = dr(4)
                         dtLCL = dr(5)
 
-                        ser_WS.Points.Add(CDbl(iTemp_X), OverallData) '                           TEMP_X GOES HERE INSTEAD OF UNIT_ID
+                        ser_WS.Points.Add(intNodeCtr, OverallData)
                     End While
                     ser_WS.Text = s
                     dr.Close()
                     'If Data Above or Below Threshold,make the series red
-                    If bTemp = CBool("TRUE") Or btempcheck = CBool("TRUE") Then
+                    If AboveUCL = True Or BelowLCL = True Then
                         ser_WS.Style.Interior = New Syncfusion.Drawing.BrushInfo(Syncfusion.Drawing.GradientStyle.ForwardDiagonal, Color.Red, Color.Red)
                     Else
                         ser_WS.Style.Interior = New Syncfusion.Drawing.BrushInfo(Syncfusion.Drawing.GradientStyle.ForwardDiagonal, Color.Green, Color.Green)
@@ -745,7 +716,7 @@ Partial Public Class Graph_UPS_BatteryStatus
             Dim dtDate As DateTime
 
             If currentIndex < Model.Count Then
-                dtDate = CDate(Model.GetXData(Fix(e.Value)))
+                dtDate = CDate(Model.GetXData(currentIndex))
 
                 e.Label = GetFormattedLabelText(dtDate)
             Else
@@ -790,8 +761,7 @@ Partial Public Class Graph_UPS_BatteryStatus
     ''' tooltip text change with the server's culture settings.
     ''' </summary>
     Private Function GetFormattedLabelText(ByVal dtX As DateTime) As String
-        Dim label As String = dtX.ToString()
-        Return label
+        Return dtX.ToString()
     End Function
 #End Region
 
